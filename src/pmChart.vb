@@ -1215,7 +1215,6 @@ Public Class pmChart
             dtVAMI = drawds.Tables("VAMI")
             If dtVAMI.Rows.Count = 0 Then Exit Sub
             dtConfig = drawds.Tables("Config")
-            Me.SetConfigParameters(chart1, dtConfig)
 
             'always weekly period drawdown VAMI=(1+return)*VAMI
             Dim XAxis_CurrencySymbol As String
@@ -1236,6 +1235,7 @@ Public Class pmChart
 
                 'bind data
                 Me.ResetChart(chart1, 2)
+                Me.SetConfigParameters(chart1, dtConfig)
                 .Gallery = Gallery.Bar
 
                 .DataSourceSettings.Fields.Clear()
@@ -2348,7 +2348,7 @@ Public Class pmChart
 
         If dtConfig.Rows(0).Table.Columns.Contains("MinimumY2") Then
             mMinY2 = CDbl(dtConfig.Rows(0)("MinimumY2"))
-            chart1.AxisY2.Max = mMinY2
+            chart1.AxisY2.Min = mMinY2
         End If
 
         If dtConfig.Rows(0).Table.Columns.Contains("MaximumY2") Then
@@ -2359,7 +2359,7 @@ Public Class pmChart
         If setXAxisScale Then
             If dtConfig.Rows(0).Table.Columns.Contains("MinimumX") Then
                 mMinX = CDbl(dtConfig.Rows(0)("MinimumX"))
-                chart1.AxisX.Max = mMinX
+                chart1.AxisX.Min = mMinX
             End If
 
             If dtConfig.Rows(0).Table.Columns.Contains("MaximumX") Then
