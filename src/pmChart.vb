@@ -1480,7 +1480,8 @@ Public Class pmChart
 
 
         Catch ex As Exception
-
+            chart1.Data.Clear()
+            Throw New Exception("Error Creating Cumulative Return and Monthly Return (" & ex.Message & ")")
         End Try
 
 

@@ -341,6 +341,11 @@ Public Class ChartBuilderTests
         Assert.Equal(Dates, SeriesX(chart, 1))
         Assert.Equal(Gallery.Bar, chart.Series(1).Gallery)
         Assert.Equal("Cumulative and monthly", chart.Titles(0).Text)
+
+        ds.Tables("Config").Columns.Remove("MinimumY")
+        Dim ex = Assert.Throws(Of Exception)(Sub() Call New pmChart().DisplayChart(pmChart.pexChartType.CumulativeReturnMonthlyReturn, chart, ds))
+        Assert.StartsWith("Error Creating Cumulative Return and Monthly Return (", ex.Message)
+        Assert.Equal(0, chart.Data.Points)
     End Sub
 
     <Fact>
