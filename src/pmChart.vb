@@ -2333,16 +2333,16 @@ Public Class pmChart
         Try
             mMinY = CDbl(dtConfig.Rows(0)("MinimumY"))
             ' The configured minimum is widened by half: MinimumY -0.20 gives an axis minimum of
-            ' -0.30.
-            chart1.AxisY.Min = mMinY * 1.5
+            ' -0.30, and MinimumY 600 gives 300.
+            chart1.AxisY.Min = mMinY - Abs(mMinY) * 0.5
         Catch ex As Exception
 
         End Try
 
         Try
             mMaxY = CDbl(dtConfig.Rows(0)("MaximumY"))
-            ' The same factor applies to the maximum: MaximumY 0.40 gives an axis maximum of 0.60.
-            chart1.AxisY.Max = mMaxY * 1.5
+            ' The maximum is widened the same way: MaximumY 0.40 gives an axis maximum of 0.60.
+            chart1.AxisY.Max = mMaxY + Abs(mMaxY) * 0.5
         Catch ex As Exception
 
         End Try

@@ -34,8 +34,12 @@ Public Class ConfigTemplateTests
     Public Sub VamiAndDrawdownKeepsTheConfigTitleAndScale()
         Dim chart = Draw(pmChart.pexChartType.VAMIandWeeklyDrawdown, VamiData("ChartTitle", "VAMI weekly", "MinimumY", 600.0, "MaximumY", 800.0))
         Assert.Equal("VAMI weekly", chart.Titles(0).Text)
-        Assert.Equal(900.0, chart.AxisY.Min)
+        Assert.Equal(300.0, chart.AxisY.Min)
         Assert.Equal(1200.0, chart.AxisY.Max)
+
+        chart = Draw(pmChart.pexChartType.VAMIandWeeklyDrawdown, VamiData("ChartTitle", "Losses", "MinimumY", -800.0, "MaximumY", -600.0))
+        Assert.Equal(-1200.0, chart.AxisY.Min)
+        Assert.Equal(-300.0, chart.AxisY.Max)
     End Sub
 
     <Fact>
