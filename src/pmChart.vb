@@ -693,7 +693,7 @@ Public Class pmChart
 
             'get DT to bind
             Dim dtSymbolEquity As DataTable = ds.Tables("ChartValues")
-            Dim iRows As Long = dtSymbolEquity.Rows.Count
+            Dim iRows As Integer = dtSymbolEquity.Rows.Count
             ' This return comes after ResetChart, so an empty table leaves a blank chart.
             If iRows = 0 Then Exit Sub
             Dim dtConfig As DataTable = ds.Tables("Config")
@@ -702,11 +702,11 @@ Public Class pmChart
             Dim dtStart As Date = CDate(dtSymbolEquity.Rows(0)(pmResources.Properties.Resources.STR_DATE))
             ' The first and last rows are taken as the start and end dates, so rows must be in
             ' date order.
-            Dim dtEnd As Date = CDate(dtSymbolEquity.Rows(CInt(iRows - 1))(pmResources.Properties.Resources.STR_DATE))
+            Dim dtEnd As Date = CDate(dtSymbolEquity.Rows(iRows - 1)(pmResources.Properties.Resources.STR_DATE))
             ' Spans of five days or fewer use the date-time format; longer spans show dates only.
             ' A Monday-to-Friday table spans four days and shows times; a thirty-day table shows
             ' dates.
-            Dim bIsWeekly As Boolean = CBool(DateDiff(DateInterval.Day, dtStart, dtEnd) <= 5)
+            Dim bIsWeekly As Boolean = DateDiff(DateInterval.Day, dtStart, dtEnd) <= 5
 
             'get currency symbol for format
             Dim XAxis_CurrencySymbol As String
@@ -729,7 +729,7 @@ Public Class pmChart
                 .AxisX.TextColor = Color.Black
                 .AxisX.Title.Font = New Font("Arial", 7, FontStyle.Bold)
                 .AxisX.LabelsFormat.Format = AxisFormat.Date
-                .AxisX.LabelsFormat.CustomFormat = CStr(IIf(bIsWeekly, pmResources.Properties.Resources.STR_DATE_TIME_FORMAT, pmResources.Properties.Resources.STR_DATE_FORMAT))
+                .AxisX.LabelsFormat.CustomFormat = If(bIsWeekly, pmResources.Properties.Resources.STR_DATE_TIME_FORMAT, pmResources.Properties.Resources.STR_DATE_FORMAT)
                 .AxisX.DataFormat.Format = AxisFormat.Date
                 .AxisX.DataFormat.CustomFormat = .AxisX.LabelsFormat.CustomFormat
                 .AxisX.ResetScale()
@@ -797,15 +797,15 @@ Public Class pmChart
 
             'get DT to bind
             Dim dtCumulativeEquity As DataTable = opends.Tables("CumulativeEquity")
-            Dim iRows As Long = dtCumulativeEquity.Rows.Count
+            Dim iRows As Integer = dtCumulativeEquity.Rows.Count
             If iRows = 0 Then Exit Sub
 
             'check time period - if < 1 yr -> show day/mo; else show month/year
             Dim dtStart As Date = CDate(dtCumulativeEquity.Rows(0)(pmResources.Properties.Resources.STR_DATE))
-            Dim dtEnd As Date = CDate(dtCumulativeEquity.Rows(CInt(iRows - 1))(pmResources.Properties.Resources.STR_DATE))
+            Dim dtEnd As Date = CDate(dtCumulativeEquity.Rows(iRows - 1)(pmResources.Properties.Resources.STR_DATE))
             ' The same five-day rule and date-order requirement as the per-symbol equity chart
             ' apply here.
-            Dim bIsWeekly As Boolean = CBool(DateDiff(DateInterval.Day, dtStart, dtEnd) <= 5)
+            Dim bIsWeekly As Boolean = DateDiff(DateInterval.Day, dtStart, dtEnd) <= 5
 
             'get currency symbol for format
             Dim XAxis_CurrencySymbol As String
@@ -824,9 +824,9 @@ Public Class pmChart
                 .AxisX.TextColor = Color.Black
                 .AxisX.Title.Font = New Font("Arial", 7, FontStyle.Bold)
                 .AxisX.LabelsFormat.Format = AxisFormat.Date
-                .AxisX.LabelsFormat.CustomFormat = CStr(IIf(bIsWeekly, pmResources.Properties.Resources.STR_DATE_TIME_FORMAT, pmResources.Properties.Resources.STR_DATE_FORMAT))
+                .AxisX.LabelsFormat.CustomFormat = If(bIsWeekly, pmResources.Properties.Resources.STR_DATE_TIME_FORMAT, pmResources.Properties.Resources.STR_DATE_FORMAT)
                 .AxisX.DataFormat.Format = AxisFormat.Date
-                .AxisX.DataFormat.CustomFormat = CStr(IIf(bIsWeekly, pmResources.Properties.Resources.STR_DATE_TIME_FORMAT, pmResources.Properties.Resources.STR_DATE_FORMAT))
+                .AxisX.DataFormat.CustomFormat = If(bIsWeekly, pmResources.Properties.Resources.STR_DATE_TIME_FORMAT, pmResources.Properties.Resources.STR_DATE_FORMAT)
                 .AxisX.ResetScale()
                 .AxisX.ForceZero = False
                 .AxisX.AutoScale = True
@@ -1760,15 +1760,15 @@ Public Class pmChart
             ' line, then markers for trade opens, winning closes and losing closes.
             Me.ResetChart(chart1, 4)
             Dim dtEquity As DataTable = EquityDS.Tables("Equity")
-            Dim iRows As Long = dtEquity.Rows.Count
+            Dim iRows As Integer = dtEquity.Rows.Count
             If iRows = 0 Then
                 chart1.Data.Clear()
                 Exit Sub
             End If
             'check time period - if < 1 yr -> show day/mo; else show month/year
             Dim dtStart As Date = CDate(dtEquity.Rows(0)(pmResources.Properties.Resources.STR_DATE))
-            Dim dtEnd As Date = CDate(dtEquity.Rows(CInt(iRows - 1))(pmResources.Properties.Resources.STR_DATE))
-            Dim bIsWeekly As Boolean = CBool(DateDiff(DateInterval.Day, dtStart, dtEnd) <= 5)
+            Dim dtEnd As Date = CDate(dtEquity.Rows(iRows - 1)(pmResources.Properties.Resources.STR_DATE))
+            Dim bIsWeekly As Boolean = DateDiff(DateInterval.Day, dtStart, dtEnd) <= 5
             chart1.Gallery = Gallery.Lines
 
             Dim dt_GraphConfig As DataTable
@@ -1811,9 +1811,9 @@ Public Class pmChart
                 .AxisX.TextColor = Color.Black
                 .AxisX.Title.Font = New Font("Arial", 7, FontStyle.Bold)
                 .AxisX.LabelsFormat.Format = AxisFormat.DateTime
-                .AxisX.LabelsFormat.CustomFormat = CStr(IIf(bIsWeekly, pmResources.Properties.Resources.STR_DATE_TIME_FORMAT, pmResources.Properties.Resources.STR_DATE_FORMAT))
+                .AxisX.LabelsFormat.CustomFormat = If(bIsWeekly, pmResources.Properties.Resources.STR_DATE_TIME_FORMAT, pmResources.Properties.Resources.STR_DATE_FORMAT)
                 .AxisX.DataFormat.Format = AxisFormat.DateTime
-                .AxisX.DataFormat.CustomFormat = CStr(IIf(bIsWeekly, pmResources.Properties.Resources.STR_DATE_TIME_FORMAT, pmResources.Properties.Resources.STR_DATE_FORMAT))
+                .AxisX.DataFormat.CustomFormat = If(bIsWeekly, pmResources.Properties.Resources.STR_DATE_TIME_FORMAT, pmResources.Properties.Resources.STR_DATE_FORMAT)
                 .AxisX.LabelAngle = 0
                 .AxisX.Step = -1
                 .AxisX.Grids.Major.TickMark = TickMark.Outside
@@ -2062,13 +2062,13 @@ Public Class pmChart
     Public Sub OpenPositionPct(ByRef chart1 As Chart, OpenDs As DataSet)
         Try
             Dim dtOpenPos As DataTable = OpenDs.Tables("OpenPos")
-            Dim iRows As Long = dtOpenPos.Rows.Count
+            Dim iRows As Integer = dtOpenPos.Rows.Count
             If iRows = 0 Then Exit Sub
             'check time period - if < 1 yr -> show day/mo; else show month/year
             Dim dtStart As Date = CDate(dtOpenPos.Rows(0)(pmResources.Properties.Resources.STR_DATE))
-            Dim dtEnd As Date = CDate(dtOpenPos.Rows(CInt(iRows - 1))(pmResources.Properties.Resources.STR_DATE))
+            Dim dtEnd As Date = CDate(dtOpenPos.Rows(iRows - 1)(pmResources.Properties.Resources.STR_DATE))
             ' The same five-day rule and date-order requirement as the equity charts apply here.
-            Dim bIsWeekly As Boolean = CBool(DateDiff(DateInterval.Day, dtStart, dtEnd) <= 5)
+            Dim bIsWeekly As Boolean = DateDiff(DateInterval.Day, dtStart, dtEnd) <= 5
             With chart1
                 Me.ResetChart(chart1, 1)
                 .AxisY.Visible = True
@@ -2084,9 +2084,9 @@ Public Class pmChart
                 .AxisX.TextColor = Color.Black
                 .AxisX.Title.Font = New Font("Arial", 7, FontStyle.Bold)
                 .AxisX.LabelsFormat.Format = AxisFormat.Date
-                .AxisX.LabelsFormat.CustomFormat = CStr(IIf(bIsWeekly, pmResources.Properties.Resources.STR_DATE_TIME_FORMAT, pmResources.Properties.Resources.STR_DATE_FORMAT))
+                .AxisX.LabelsFormat.CustomFormat = If(bIsWeekly, pmResources.Properties.Resources.STR_DATE_TIME_FORMAT, pmResources.Properties.Resources.STR_DATE_FORMAT)
                 .AxisX.DataFormat.Format = AxisFormat.Date
-                .AxisX.DataFormat.CustomFormat = CStr(IIf(bIsWeekly, pmResources.Properties.Resources.STR_DATE_TIME_FORMAT, pmResources.Properties.Resources.STR_DATE_FORMAT))
+                .AxisX.DataFormat.CustomFormat = If(bIsWeekly, pmResources.Properties.Resources.STR_DATE_TIME_FORMAT, pmResources.Properties.Resources.STR_DATE_FORMAT)
 
                 .AxisY.TextColor = Color.Black
                 .AxisY.Title.Font = New Font("Arial", 7, FontStyle.Bold)
@@ -2143,12 +2143,12 @@ Public Class pmChart
     Public Sub OpenPosition(ByRef chart1 As Chart, OpenDs As DataSet)
         Try
             Dim dtOpenPos As DataTable = OpenDs.Tables("OpenPos")
-            Dim iRows As Long = dtOpenPos.Rows.Count
+            Dim iRows As Integer = dtOpenPos.Rows.Count
             If iRows = 0 Then Exit Sub
             'check time period - if < 1 yr -> show day/mo; else show month/year
             Dim dtStart As Date = CDate(dtOpenPos.Rows(0)(pmResources.Properties.Resources.STR_DATE))
-            Dim dtEnd As Date = CDate(dtOpenPos.Rows(CInt(iRows - 1))(pmResources.Properties.Resources.STR_DATE))
-            Dim bIsWeekly As Boolean = CBool(DateDiff(DateInterval.Day, dtStart, dtEnd) <= 5)
+            Dim dtEnd As Date = CDate(dtOpenPos.Rows(iRows - 1)(pmResources.Properties.Resources.STR_DATE))
+            Dim bIsWeekly As Boolean = DateDiff(DateInterval.Day, dtStart, dtEnd) <= 5
 
             With chart1
                 Me.ResetChart(chart1, 1)
@@ -2171,9 +2171,9 @@ Public Class pmChart
                 .AxisX.TextColor = Color.Black
                 .AxisX.Title.Font = New Font("Arial", 7, FontStyle.Bold)
                 .AxisX.LabelsFormat.Format = AxisFormat.Date
-                .AxisX.LabelsFormat.CustomFormat = CStr(IIf(bIsWeekly, pmResources.Properties.Resources.STR_DATE_TIME_FORMAT, pmResources.Properties.Resources.STR_DATE_FORMAT))
+                .AxisX.LabelsFormat.CustomFormat = If(bIsWeekly, pmResources.Properties.Resources.STR_DATE_TIME_FORMAT, pmResources.Properties.Resources.STR_DATE_FORMAT)
                 .AxisX.DataFormat.Format = AxisFormat.Date
-                .AxisX.DataFormat.CustomFormat = CStr(IIf(bIsWeekly, pmResources.Properties.Resources.STR_DATE_TIME_FORMAT, pmResources.Properties.Resources.STR_DATE_FORMAT))
+                .AxisX.DataFormat.CustomFormat = If(bIsWeekly, pmResources.Properties.Resources.STR_DATE_TIME_FORMAT, pmResources.Properties.Resources.STR_DATE_FORMAT)
 
                 .AxisY.TextColor = Color.Black
                 .AxisY.Title.Font = New Font("Arial", 7, FontStyle.Bold)
@@ -2477,8 +2477,8 @@ Public Class pmChart
         chart1.AxisX.Grids.Major.Visible = False
         chart1.AxisY.Grids.Major.Visible = False
         chart1.AxisY2.Grids.Major.Visible = False
-        chart1.AxisX.LabelsFormat.CustomFormat = CStr(0) 'MUST BE SET TO SOMETHING MEANINGLESS OR IT CRASHES!!!
-        chart1.AxisY.LabelsFormat.CustomFormat = CStr(0)
+        chart1.AxisX.LabelsFormat.CustomFormat = "0" 'MUST BE SET TO SOMETHING MEANINGLESS OR IT CRASHES!!!
+        chart1.AxisY.LabelsFormat.CustomFormat = "0"
         chart1.AxisX.LabelsFormat.Format = AxisFormat.General
         chart1.AxisY.LabelsFormat.Format = AxisFormat.General
         chart1.AxisX.LabelAngle = 0
