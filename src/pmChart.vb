@@ -1061,9 +1061,8 @@ Public Class pmChart
         Dim interval As Long
         Dim SourceTable As String = ""
         Dim SourceField As String = ""
-        Dim XAxis_Format As Integer
-        Dim XAxis_NumberFormat As String = ""
-        Dim YAxis_Format As String = ""
+        Dim YAxis_Format As AxisFormat
+        Dim YAxis_CustomFormat As String = ""
         Dim YAxis_Decimals As Integer = 2
         Dim seriesTitle As String = ""
         ' Only the six rolling types set a source table. interval fills only the series name and
@@ -1074,15 +1073,15 @@ Public Class pmChart
                 interval = 12
                 SourceTable = "RollingReturns"
                 SourceField = "RollingReturnPct"
-                XAxis_Format = 4 'FORMAT AS PERCENT
-                YAxis_Format = "#0.00%"
+                YAxis_Format = AxisFormat.Percentage
+                YAxis_CustomFormat = "#0.00%"
                 seriesTitle = pmResources.Properties.Resources.STR_ROLLING_RETURN_PCT
             Case pexChartType.MonthRollingSharp12
                 interval = 12
                 SourceTable = "RollingSharpe"
                 SourceField = "RollingSharpeRatio"
-                XAxis_Format = 1 'FORMAT AS NUMBER
-                YAxis_Format = "#0.0000"
+                YAxis_Format = AxisFormat.Number
+                YAxis_CustomFormat = "#0.0000"
                 ' Sharpe ratios are plain numbers shown with four decimals. The return types use
                 ' the two-decimal percent format, where 0.1234 shows as 12.34%.
                 YAxis_Decimals = 4
@@ -1091,30 +1090,30 @@ Public Class pmChart
                 interval = 24
                 SourceTable = "RollingReturns"
                 SourceField = "RollingReturnPct"
-                XAxis_Format = 4 'FORMAT AS PERCENT
-                YAxis_Format = "#0.00%"
+                YAxis_Format = AxisFormat.Percentage
+                YAxis_CustomFormat = "#0.00%"
                 seriesTitle = pmResources.Properties.Resources.STR_ROLLING_RETURN_PCT
             Case pexChartType.MonthRollingSharp24
                 interval = 24
                 SourceTable = "RollingSharpe"
                 SourceField = "RollingSharpeRatio"
-                XAxis_Format = 1 'FORMAT AS NUMBER
-                YAxis_Format = "#0.0000"
+                YAxis_Format = AxisFormat.Number
+                YAxis_CustomFormat = "#0.0000"
                 YAxis_Decimals = 4
                 seriesTitle = pmResources.Properties.Resources.STR_ROLLING_SHARPE
             Case pexChartType.MonthRollingReturn36
                 interval = 36
                 SourceTable = "RollingReturns"
                 SourceField = "RollingReturnPct"
-                XAxis_Format = 4 'FORMAT AS PERCENT
-                YAxis_Format = "#0.00%"
+                YAxis_Format = AxisFormat.Percentage
+                YAxis_CustomFormat = "#0.00%"
                 seriesTitle = pmResources.Properties.Resources.STR_ROLLING_RETURN_PCT
             Case pexChartType.MonthRollingSharp36
                 interval = 36
                 SourceTable = "RollingSharpe"
                 SourceField = "RollingSharpeRatio"
-                XAxis_Format = 1 'FORMAT AS NUMBER
-                YAxis_Format = "#0.0000"
+                YAxis_Format = AxisFormat.Number
+                YAxis_CustomFormat = "#0.0000"
                 YAxis_Decimals = 4
                 seriesTitle = pmResources.Properties.Resources.STR_ROLLING_SHARPE
         End Select
@@ -1133,11 +1132,11 @@ Public Class pmChart
                 .AxisY.AutoScale = True
                 .AxisY.Title.Font = New Font("Arial", 7, FontStyle.Bold)
                 'set axis format
-                .AxisY.LabelsFormat.Format = CType(XAxis_Format, AxisFormat)
-                .AxisY.LabelsFormat.CustomFormat = YAxis_Format
+                .AxisY.LabelsFormat.Format = YAxis_Format
+                .AxisY.LabelsFormat.CustomFormat = YAxis_CustomFormat
                 .AxisY.LabelsFormat.Decimals = YAxis_Decimals
-                .AxisY.DataFormat.Format = CType(XAxis_Format, AxisFormat)
-                .AxisY.DataFormat.CustomFormat = YAxis_Format
+                .AxisY.DataFormat.Format = YAxis_Format
+                .AxisY.DataFormat.CustomFormat = YAxis_CustomFormat
                 .AxisY.DataFormat.Decimals = YAxis_Decimals
                 .AxisX.Title.Font = New Font("Arial", 7, FontStyle.Bold)
                 .AxisX.AutoScale = True
