@@ -446,15 +446,6 @@ Public Class pmChart
                 Dim dtConfig As DataTable = opends.Tables("Config")
                 Me.SetConfigParameters(chart1, dtConfig)
 
-                Dim XAxis_Format As String
-                Dim XAxis_CurrencySymbol As String
-
-                Try
-                    XAxis_CurrencySymbol = dtConfig.Rows(0)("CurrencySymbol").ToString.Trim
-                Catch ex As Exception
-                    XAxis_Format = "Number"
-                End Try
-
                 .DataSource = dtDistReturn
 
                 .AxisX.Title.Text = pmResources.Properties.Resources.STR_INTERVAL
@@ -497,7 +488,6 @@ Public Class pmChart
     Public Sub MaxEx(ByVal itype As pexChartType,
                      ByRef chart1 As Chart,
                      ByVal opends As DataSet)
-        Dim XAxis_Format As String
         Dim XAxis_Currency As String
         Dim XAxis_Title As String = ""
 
@@ -892,7 +882,6 @@ Public Class pmChart
 
     'PORTFOLIO PROFIT - PIE OF PROFIT CONTRIBUTION
     Public Sub PortProfit(ByRef chart1 As Chart, opends As DataSet)
-        Dim currencyName As String
         Try
             Dim dtPortProf As DataTable = opends.Tables("PortProfit")
             ' An empty table returns before ResetChart, so the previous chart stays on screen.
@@ -992,14 +981,6 @@ Public Class pmChart
 
                 Dim dtConfig As DataTable = OpenDS.Tables("Config")
                 Me.SetConfigParameters(chart1, dtConfig)
-
-                Dim XAxis_CurrencySymbol As String
-
-                Try
-                    XAxis_CurrencySymbol = dtConfig.Rows(0)("CurrencySymbol").ToString.Trim
-                Catch ex As Exception
-                    XAxis_CurrencySymbol = ""
-                End Try
 
                 .AxisX.AutoScroll = False
                 .Gallery = Gallery.Bar
@@ -1117,7 +1098,6 @@ Public Class pmChart
                 YAxis_Decimals = 4
                 seriesTitle = pmResources.Properties.Resources.STR_ROLLING_SHARPE
         End Select
-        Dim XAxis_CurrencySymbol As String
 
         Try
             dtRollingReturn = RollingDS.Tables(SourceTable) 'assuming that either table is 0 len - so check only one!
@@ -1156,12 +1136,6 @@ Public Class pmChart
 
                 dtRolling_Config = RollingDS.Tables("Config")
                 Me.SetConfigParameters(chart1, dtRolling_Config)
-
-                Try
-                    XAxis_CurrencySymbol = dtRolling_Config.Rows(0)("CurrencySymbol").ToString.Trim
-                Catch ex As Exception
-
-                End Try
 
                 .AllSeries.Border.Color = Color.Blue
 
@@ -1401,7 +1375,6 @@ Public Class pmChart
     'CUMM RETURN and MONTHLY RETURN
     Public Sub CummReturnAndMonthlyReturn(ByRef chart1 As Chart,
                                           ds As DataSet)
-        Dim XAxis_CurrencySymbol As String
         Try
             Dim dtCummReturnMonthlyReturn As DataTable = ds.Tables("ReturnMonthly")
             If dtCummReturnMonthlyReturn.Rows.Count = 0 Then Exit Sub
@@ -1488,7 +1461,6 @@ Public Class pmChart
 
     'Daily Drawdown and Cumm Return
     Public Sub CummReturnAndDailyDrawDown(ByRef chart1 As Chart, DrawDs As DataSet)
-        Dim XAxis_CurrencySymbol As String
         Try
             Dim dtCummReturnDraw As DataTable = DrawDs.Tables("ReturnDraw")
             If dtCummReturnDraw.Rows.Count = 0 Then Exit Sub
@@ -1537,12 +1509,6 @@ Public Class pmChart
                 Dim dtConfig As DataTable = DrawDs.Tables("Config")
                 Me.SetConfigParameters(chart1, dtConfig)
 
-                Try
-                    XAxis_CurrencySymbol = dtConfig.Rows(0)("CurrencySymbol").ToString.Trim
-                Catch ex As Exception
-
-                End Try
-
                 .AllSeries.Border.Color = Color.Blue
                 .PlotAreaMargin.Left = 65
                 .PlotAreaMargin.Top = 5
@@ -1577,8 +1543,6 @@ Public Class pmChart
     'CUMULATIVE RETURN
     Public Sub CumulativePct(ByRef chart1 As Chart, OpenDS As DataSet)
 
-        Dim XAxis_CurrencySymbol As String
-
         Try
             Dim dt_CummulativePctReturn As DataTable = OpenDS.Tables("CumulativePct")
             If dt_CummulativePctReturn.Rows.Count = 0 Then Exit Sub
@@ -1592,12 +1556,6 @@ Public Class pmChart
 
                 Dim dtConfig As DataTable = OpenDS.Tables("Config")
                 Me.SetConfigParameters(chart1, dtConfig)
-
-                Try
-                    XAxis_CurrencySymbol = dtConfig.Rows(0)("CurrencySymbol").ToString.Trim
-                Catch ex As Exception
-
-                End Try
 
                 .AxisY.ForceZero = False
                 .AxisY.AdjustScale()
@@ -1656,7 +1614,6 @@ Public Class pmChart
     Public Sub MaxExPct(ByVal itype As pexChartType,
                         ByRef chart1 As Chart,
                         ByVal MaxAdvDS As DataSet)
-        Dim XAxis_CurrencySymbol As String
         Dim XAxis_Title As String = ""
 
         Try
@@ -1680,12 +1637,6 @@ Public Class pmChart
 
                 Dim dtConfig As DataTable = MaxAdvDS.Tables("Config")
                 Me.SetConfigParameters(chart1, dtConfig)
-
-                Try
-                    XAxis_CurrencySymbol = dtConfig.Rows(0)("CurrencySymbol").ToString.Trim
-                Catch ex As Exception
-
-                End Try
 
                 'Max Ex X is returns (% or $) and is ALWAYS scalar - use numerical axes and not category sigma
                 .AxisX.TextColor = Color.Black
@@ -1772,7 +1723,6 @@ Public Class pmChart
 
             Dim dt_GraphConfig As DataTable
             dt_GraphConfig = EquityDS.Tables("Config")
-            Dim XAxis_MarkerSize As Integer
             Dim XAxis_CurrencySymbol As String
             Me.SetConfigParameters(chart1, dt_GraphConfig)
             Try
