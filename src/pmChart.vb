@@ -363,8 +363,8 @@ Public Class pmChart
                 .Series(0).MarkerShape = MarkerShape.Circle
 
                 'ADD AVG EFFICIENCY
-                Dim containerGrid As New CustomGridLine()
-                With containerGrid
+                Dim averageLine As New CustomGridLine()
+                With averageLine
                     .Style = Drawing2D.DashStyle.Solid
                     .Color = tsiCustomization.Instance.ColorNegativeValue
                     ' The line sits at mConstLine on the Y axis. The axis shows fractions as
@@ -378,7 +378,7 @@ Public Class pmChart
                     .Font = New Font("Arial", 9, FontStyle.Bold)
                     .TextColor = Color.Black
                 End With
-                .AxisY.CustomGridLines.Add(containerGrid)
+                .AxisY.CustomGridLines.Add(averageLine)
 
                 .PlotAreaMargin.Left = 65
                 .PlotAreaMargin.Top = 5
@@ -488,7 +488,7 @@ Public Class pmChart
     Public Sub MaxEx(ByVal itype As pexChartType,
                      ByRef chart1 As Chart,
                      ByVal opends As DataSet)
-        Dim XAxis_Currency As String
+        Dim XAxis_CurrencySymbol As String
         Dim XAxis_Title As String = ""
 
         Try
@@ -516,9 +516,9 @@ Public Class pmChart
                 Me.SetConfigParameters(chart1, dtConfig)
 
                 Try
-                    XAxis_Currency = dtConfig.Rows(0)("CurrencySymbol").ToString.Trim
+                    XAxis_CurrencySymbol = dtConfig.Rows(0)("CurrencySymbol").ToString.Trim
                 Catch ex As Exception
-                    XAxis_Currency = ""
+                    XAxis_CurrencySymbol = ""
                 End Try
 
                 'Max Ex X is retruns (% or $) and is ALWAYS scalar - use numerical axes and not category sigma
@@ -560,7 +560,7 @@ Public Class pmChart
                 .AxisY.LabelsFormat.Format = AxisFormat.Currency
                 ' The currency symbol is passed for both format arguments. It comes out empty when
                 ' Config has no CurrencySymbol column.
-                .AxisY.LabelsFormat.CustomFormat = String.Format(pmResources.Properties.Resources.STR_CURRENCY_FORMAT, XAxis_Currency, XAxis_Currency)
+                .AxisY.LabelsFormat.CustomFormat = String.Format(pmResources.Properties.Resources.STR_CURRENCY_FORMAT, XAxis_CurrencySymbol, XAxis_CurrencySymbol)
                 .AxisY.LabelsFormat.Decimals = 2
                 .AxisY.DataFormat.Format = AxisFormat.Currency
                 .AxisY.DataFormat.CustomFormat = .AxisY.LabelsFormat.CustomFormat
@@ -603,9 +603,9 @@ Public Class pmChart
 
             ' The reset comes before the empty check, so an empty table leaves a blank chart.
             Me.ResetChart(chart1, 2)
-            Dim dtTradingVolume As DataTable = ds.Tables("ChartValues")
-            dtTradingVolume.DefaultView.Sort = "Symbol"
-            If dtTradingVolume.Rows.Count = 0 Then Exit Sub
+            Dim dtSymbolPNL As DataTable = ds.Tables("ChartValues")
+            dtSymbolPNL.DefaultView.Sort = "Symbol"
+            If dtSymbolPNL.Rows.Count = 0 Then Exit Sub
 
             chart1.Gallery = Gallery.Lines
             Dim dtConfig As DataTable = ds.Tables("Config")
@@ -620,8 +620,8 @@ Public Class pmChart
                 ' the legend is hidden below.
                 .DataSourceSettings.Fields.Add(New FieldMap("Symbol", FieldUsage.Label))
                 .DataSourceSettings.Fields.Add(New FieldMap("PNL", FieldUsage.Value))
-                .DataSourceSettings.DataSource = dtTradingVolume
-                .DataSource = dtTradingVolume
+                .DataSourceSettings.DataSource = dtSymbolPNL
+                .DataSource = dtSymbolPNL
 
                 Me.SetConfigParameters(chart1, dtConfig)
 
