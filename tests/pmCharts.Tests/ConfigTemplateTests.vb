@@ -4,7 +4,7 @@ Imports ChartFX.WinForms
 Imports pmDataSetProviders
 Imports R = pmResources.Properties.Resources
 
-''' <summary>Config settings (J26) and chart templates (J25).</summary>
+''' <summary>Config settings and chart templates.</summary>
 Public Class ConfigTemplateTests
     Private Shared Function VamiData(ParamArray config As Object()) As DataSet
         Dim ds As New DataSet
