@@ -272,7 +272,7 @@ Public Class pmChart
         ' what the builder just set. The file name uses the enum's integer value, so EmptyChart
         ' loads chstype0.dat. It also runs when a builder returned early on an empty table. It is
         ' not reached when a builder throws, because the exception leaves this method first.
-        ApplyTemplate(chart1, CInt(iChartType))
+        ApplyTemplate(chart1, iChartType)
     End Sub
 
     ''' <summary>
